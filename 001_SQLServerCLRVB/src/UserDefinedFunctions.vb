@@ -59,9 +59,10 @@ Public Class UserDefinedFunctions
                     intPrecision = intPrecision - intScale
                   End If
                   ' The leading space and trailing "." guarantee a point to find for whole
-                  ' numbers, and dropping "-" keeps the sign out of the digit count.
-                  Dim strInteger As String = " " & CType(sqldec.Value, String).Replace("-", "") & "."
-                  strInteger = strInteger.Substring(0, strInteger.IndexOf(".")).Trim
+                  ' numbers, and dropping "-" and leading zeros keeps the sign and the 0 of 0.5 out
+                  ' of the digit count.
+                  Dim strInteger As String = " " & sqldec.ToString.Replace("-", "") & "."
+                  strInteger = strInteger.Substring(0, strInteger.IndexOf(".")).Trim.TrimStart("0"c)
                   If strInteger.Length > intPrecision Then
                     sqlReturn = False
                   End If

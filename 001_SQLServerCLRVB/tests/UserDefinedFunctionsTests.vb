@@ -23,6 +23,7 @@ Public Class UserDefinedFunctionsTests
   Public Sub DecimalAllowsPrecisionMinusScaleDigitsBeforeThePointNotCountingTheSign()
     Assert.True(UserDefinedFunctions.fnIsNumeric(New SqlString("-123.45"), " Decimal(5,2) ").Value)
     Assert.False(UserDefinedFunctions.fnIsNumeric(New SqlString("1234.5"), "decimal(5,2)").Value)
+    Assert.True(UserDefinedFunctions.fnIsNumeric(New SqlString("0.5"), "decimal(2,2)").Value)
   End Sub
 
   <Fact>

@@ -138,10 +138,10 @@ public class UserDefinedFunctions
                                     }
                                     // The minus sign is removed and a trailing point is appended
                                     // so IndexOf always finds one, so the integer part is
-                                    // everything before the first point; 123.45 gives "123", 42
-                                    // gives "42".
-                                    string sText = " " + j.Value.ToString().Replace("-", "") + ".";
-                                    string v = sText.Substring(0, sText.IndexOf(".")).Trim();
+                                    // everything before the first point, leading zeros dropped;
+                                    // 123.45 gives "123", 42 gives "42", 0.5 gives "".
+                                    string sText = " " + j.ToString().Replace("-", "") + ".";
+                                    string v = sText.Substring(0, sText.IndexOf(".")).Trim().TrimStart('0');
 
                                     if (v.Length > precisionValue) sbIsValid = false;
                                 }

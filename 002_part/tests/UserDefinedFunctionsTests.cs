@@ -40,6 +40,7 @@ public class UserDefinedFunctionsTests
     {
         Assert.True(UserDefinedFunctions.fnIsNumeric(new SqlString("-123.45"), " Decimal(5,2) ").Value);
         Assert.False(UserDefinedFunctions.fnIsNumeric(new SqlString("1234.5"), "decimal(5,2)").Value);
+        Assert.True(UserDefinedFunctions.fnIsNumeric(new SqlString("0.5"), "decimal(2,2)").Value);
     }
 
     [Fact]
