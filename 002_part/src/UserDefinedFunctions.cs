@@ -64,7 +64,7 @@ public class UserDefinedFunctions
         string sErrMessage = string.Empty;
 
         // Get Sqltype and Option, example decimal(3,2).
-        string sCheckType = sqltype.ToString().Trim().ToLower();
+        string sCheckType = sqltype.Trim().ToLower();
         string sFormat = string.Empty;
 
         // Parse the Input type for format.
@@ -102,9 +102,9 @@ public class UserDefinedFunctions
                     break;
                 case ("decimal"):
                 case ("numeric"):
-                    SqlDecimal j = new SqlDecimal();
-                    j = field.ToSqlDecimal();
-                    if (!j.IsNull)
+                    SqlDecimal decValue = new SqlDecimal();
+                    decValue = field.ToSqlDecimal();
+                    if (!decValue.IsNull)
                     {
                         sbIsValid = true;
 
@@ -140,10 +140,10 @@ public class UserDefinedFunctions
                                     // so IndexOf always finds one, so the integer part is
                                     // everything before the first point, leading zeros dropped;
                                     // 123.45 gives "123", 42 gives "42", 0.5 gives "".
-                                    string sText = " " + j.ToString().Replace("-", "") + ".";
-                                    string v = sText.Substring(0, sText.IndexOf(".")).Trim().TrimStart('0');
+                                    string sText = " " + decValue.ToString().Replace("-", "") + ".";
+                                    string sInteger = sText.Substring(0, sText.IndexOf(".")).Trim().TrimStart('0');
 
-                                    if (v.Length > precisionValue) sbIsValid = false;
+                                    if (sInteger.Length > precisionValue) sbIsValid = false;
                                 }
                             }
                         }
