@@ -11,7 +11,7 @@ Public Class UserDefinedFunctions
   Public Shared Function fnIsNumeric(ByVal field As SqlString, ByVal sqltype As String) As SqlBoolean
     Dim strMsgError As String = String.Empty
     Dim sqlReturn As New SqlBoolean(0)
-    Dim strtype As String = sqltype.ToString.Trim.ToLower
+    Dim strtype As String = sqltype.Trim.ToLower
     Dim strformat As String = String.Empty
     If strtype.Contains("(") Then
       ' "decimal(10,2)" splits into strformat "10,2" and strtype "decimal".
@@ -83,9 +83,9 @@ Public Class UserDefinedFunctions
             sqlReturn = True
           End If
         Case "money"
-          Dim sqlmony As New SqlTypes.SqlMoney
-          sqlmony = field.ToSqlMoney
-          If Not sqlmony.IsNull Then
+          Dim sqlmoney As New SqlTypes.SqlMoney
+          sqlmoney = field.ToSqlMoney
+          If Not sqlmoney.IsNull Then
             sqlReturn = True
           End If
         Case "real"
@@ -101,12 +101,12 @@ Public Class UserDefinedFunctions
             sqlReturn = True
           End If
         Case "smallmoney"
-          Dim sqlsmonty As New SqlTypes.SqlMoney
-          sqlsmonty = field.ToSqlMoney
-          If Not sqlsmonty.IsNull Then
+          Dim sqlsmallmoney As New SqlTypes.SqlMoney
+          sqlsmallmoney = field.ToSqlMoney
+          If Not sqlsmallmoney.IsNull Then
             ' The value parses as money first, then must fit the smallmoney range -214748.3648 to
             ' 214748.3647.
-            If Convert.ToDouble(sqlsmonty.Value) >= -214748.3648 AndAlso Convert.ToDouble(sqlsmonty.Value) <= 214748.3647 Then
+            If sqlsmallmoney.Value >= -214748.3648 AndAlso sqlsmallmoney.Value <= 214748.3647 Then
               sqlReturn = True
             End If
           End If
@@ -132,16 +132,16 @@ Public Class UserDefinedFunctions
     Dim dec As New SqlDecimal
     If Not field.IsNull Then
       Try
-        Dim var As SqlDecimal
+        Dim sqldec As SqlDecimal
         If field.Value.StartsWith("0x") Then
           ' "0x1F" becomes "31" before the decimal conversion.
           field = Convert.ToInt64(field.Value, 16).ToString
         End If
         ' "$12.50" becomes "12.50", and ".." collapses to a single point.
         field = field.Value.Replace("..", ".").Replace("$", "")
-        var = field.ToSqlDecimal
-        If Not var.IsNull Then
-          dec = var
+        sqldec = field.ToSqlDecimal
+        If Not sqldec.IsNull Then
+          dec = sqldec
         End If
       Catch ex As Exception
 
