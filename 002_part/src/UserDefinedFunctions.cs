@@ -40,7 +40,7 @@ public class UserDefinedFunctions
                     decValue = decTemp;
                 }
             }
-            catch (Exception ex)
+            catch (Exception)
             {
 
             }
@@ -201,7 +201,7 @@ public class UserDefinedFunctions
                     break;
             }
         }
-        catch (Exception ex)
+        catch (Exception)
         {
             // An error message is set only for an unknown type, which does not throw, so a parse
             // failure returns false here.
@@ -230,7 +230,7 @@ public class UserDefinedFunctions
             dValue = field.ToSqlDouble();
 
         }
-        catch (Exception ex)
+        catch (Exception)
         {
         }
 
